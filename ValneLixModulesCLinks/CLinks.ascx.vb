@@ -355,7 +355,8 @@ Public MustInherit Class CLinks
     ''' <param name="ModuleID">The Id of the module to be exported</param>
     ''' -----------------------------------------------------------------------------
     Public Function ExportModule(ByVal ModuleID As Integer) As String Implements Entities.Modules.IPortable.ExportModule
-
+        Dim objCLinks As New CLinkController
+        Return <clinks><%= From l As CLinkInfo In objCLinks.GetCLinks(ModuleID) Select <clink><title><%= l.Title %></title><url><%= l.Url %></url><imageurl><%= l.ImageUrl %></imageurl><categoryid><%= l.CategoryId %></categoryid><vieworder><%= l.ViewOrder %></vieworder><description><%= l.Description %></description></clink> %></clinks>.ToString()
     End Function
 
     ''' -----------------------------------------------------------------------------
@@ -368,7 +369,9 @@ Public MustInherit Class CLinks
     ''' <param name="UserId">The Id of the user performing the import</param>
     ''' -----------------------------------------------------------------------------
     Public Sub ImportModule(ByVal ModuleID As Integer, ByVal Content As String, ByVal Version As String, ByVal UserID As Integer) Implements Entities.Modules.IPortable.ImportModule
-
+        For Each xmlCLink As XElement In XElement.Parse(Content).<clink>
+            DataProvider.Instance().AddCLink(ModuleID, xmlCLink.<categoryid>.Value, UserID.ToString, xmlCLink.<title>.Value, xmlCLink.<url>.Value, xmlCLink.<imageurl>.Value, xmlCLink.<vieworder>.Value, xmlCLink.<description>.Value)
+        Next
     End Sub
 
     ''' -----------------------------------------------------------------------------
@@ -378,7 +381,12 @@ Public MustInherit Class CLinks
     ''' <param name="ModInfo">The ModuleInfo for the module to be Indexed</param>
     ''' -----------------------------------------------------------------------------
     Public Function GetSearchItems(ByVal ModInfo As Entities.Modules.ModuleInfo) As Services.Search.SearchItemInfoCollection Implements Entities.Modules.ISearchable.GetSearchItems
-
+        Dim SearchItemCollection As New Services.Search.SearchItemInfoCollection
+        Dim objCLinks As New CLinkController
+        For Each l As CLinkInfo In objCLinks.GetCLinks(ModInfo.ModuleID)
+            SearchItemCollection.Add(New Services.Search.SearchItemInfo With {.Title = l.Title, .Description = l.Description, .ModuleId = ModInfo.ModuleID, .SearchKey = l.ItemID.ToString})
+        Next
+        Return SearchItemCollection
     End Function
 
 #End Region
