@@ -356,7 +356,17 @@ Public MustInherit Class CLinks
     ''' -----------------------------------------------------------------------------
     Public Function ExportModule(ByVal ModuleID As Integer) As String Implements Entities.Modules.IPortable.ExportModule
         Dim objCLinks As New CLinkController
-        Return <clinks><%= From l As CLinkInfo In objCLinks.GetCLinks(ModuleID) Select <clink><title><%= l.Title %></title><url><%= l.Url %></url><imageurl><%= l.ImageUrl %></imageurl><categoryid><%= l.CategoryId %></categoryid><vieworder><%= l.ViewOrder %></vieworder><description><%= l.Description %></description></clink> %></clinks>.ToString()
+        Return <clinks>
+                   <%= From l As CLinkInfo In objCLinks.GetCLinks(ModuleID) Select
+                       <clink>
+                           <title><%= l.Title %></title>
+                           <url><%= l.Url %></url>
+                           <imageurl><%= l.ImageUrl %></imageurl>
+                           <categoryid><%= l.CategoryId %></categoryid>
+                           <vieworder><%= l.ViewOrder %></vieworder>
+                           <description><%= l.Description %></description>
+                       </clink> %>
+               </clinks>.ToString()
     End Function
 
     ''' -----------------------------------------------------------------------------
