@@ -3,6 +3,7 @@ Imports Npgsql
 
 ' Runs the example as its users run it, and stores what the tests need beside the module's links.
 Module Site
+    Private ReadOnly ModuleIds As New Random()
     Private ReadOnly Root As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
 
     ' The page that example/run prints for the query string.
@@ -18,7 +19,7 @@ Module Site
     ' A module id of its own, with the categories 1001 News and 1002 Tools stored.
     Function NewModule() As Integer
         Execute("INSERT INTO CLinkCategories VALUES (@p0, @p1), (@p2, @p3) ON CONFLICT DO NOTHING", 1001, "News", 1002, "Tools")
-        Return New Random().Next(1000000, Integer.MaxValue)
+        Return ModuleIds.Next(1000000, Integer.MaxValue)
     End Function
 
     Sub TrackClicks(ItemID As Integer)
