@@ -97,7 +97,7 @@ Public MustInherit Class CLinks
     Public Function GetCImageLinksByCategory(ByVal CategoryName As String) As ArrayList
         Dim arr As New ArrayList()
         Dim count As Integer = 0
-        For Each l As CLinkInfo In GetImageLisks()
+        For Each l As CLinkInfo In GetImageLinks()
             If l.CategoryName = CategoryName Then
                 If Max > 0 Then
                     If count >= Max Then
@@ -139,7 +139,7 @@ Public MustInherit Class CLinks
         Next
         Return dt
     End Function
-    Private Function GetImageLisks() As ArrayList
+    Private Function GetImageLinks() As ArrayList
         Dim arr As New ArrayList()
         For Each l As CLinkInfo In allclinksarr
             ' Only links with an image are kept, for the image views.
@@ -224,7 +224,7 @@ Public MustInherit Class CLinks
         pnlDropdown.Visible = False
         pnlImage.Visible = True
         pnlCImage.Visible = False
-        lstImageLink.DataSource = GetImageLisks()
+        lstImageLink.DataSource = GetImageLinks()
         lstImageLink.DataBind()
     End Sub
     Private Sub BindCImage()
@@ -237,7 +237,7 @@ Public MustInherit Class CLinks
         pnlCImage.Visible = True
         ' Categories are taken from image links only, so a category with no image link gets no
         ' heading.
-        lstImageCategory.DataSource = GetCategoriesTable(GetImageLisks())
+        lstImageCategory.DataSource = GetCategoriesTable(GetImageLinks())
         lstImageCategory.DataBind()
     End Sub
 
