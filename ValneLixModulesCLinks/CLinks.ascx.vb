@@ -122,8 +122,7 @@ Public MustInherit Class CLinks
     End Function
     Private Function GetCategoriesTable(ByVal arr As ArrayList) As DataTable
         Dim dt As New DataTable
-        Dim dc As DataColumnCollection = dt.Columns
-        dc.Add("CategoryName", GetType(String))
+        dt.Columns.Add("CategoryName", GetType(String))
         ' The primary key makes a second row with the same CategoryName throw, and the empty
         ' Catch below swallows it, so each category appears once, in the order it is first
         ' met.
@@ -328,8 +327,7 @@ Public MustInherit Class CLinks
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
             Dim l As DropDownList = CType(e.Item.FindControl("cboCLinks"), DropDownList)
             Dim row As DataRowView = CType(e.Item.DataItem, DataRowView)
-            ' Column 0 is CategoryName, the only column of the categories table.
-            Dim cat As String = System.Convert.ToString(row(0))
+            Dim cat As String = System.Convert.ToString(row("CategoryName"))
             If cat = "" Then
                 ' The first entry heads the drop-down with an empty value, so choosing it
                 ' gives no link.
@@ -337,8 +335,7 @@ Public MustInherit Class CLinks
             Else
                 l.Items.Add(New ListItem(cat, ""))
             End If
-            Dim arr As ArrayList = GetCLinksByCategory(cat)
-            For Each li As CLinkInfo In arr
+            For Each li As CLinkInfo In GetCLinksByCategory(cat)
                 l.Items.Add(New ListItem(li.Title, FormatURL(li.Url, li.TrackClicks)))
             Next
 
