@@ -14,7 +14,7 @@ Imports DotNetNuke.Services.Exceptions
 
 ''' -----------------------------------------------------------------------------
 ''' <summary>
-'''  The ViewCLinks Class provides the UI for displaying the CLinks
+'''  The CLinks Class provides the UI for displaying the CLinks
 ''' </summary>
 ''' -----------------------------------------------------------------------------
 Public MustInherit Class CLinks
