@@ -98,7 +98,7 @@ Public Class SqlDataProvider
 
     Public Overrides Function GetCLinks(ByVal ModuleID As Integer) As IDataReader
         ' Closing the returned reader closes its connection, so the caller must close it.
-        Return CType(SqlHelper.ExecuteReader(ConnectionString, DatabaseOwner & ObjectQualifier & "GetCLinks", ModuleID), IDataReader)
+        Return SqlHelper.ExecuteReader(ConnectionString, DatabaseOwner & ObjectQualifier & "GetCLinks", ModuleID)
     End Function
 
     Public Overrides Sub DeleteCLink(ByVal ItemID As Integer)
@@ -106,7 +106,7 @@ Public Class SqlDataProvider
     End Sub
 
     Public Overrides Function GetCLink(ByVal ItemID As Integer, ByVal ModuleId As Integer) As IDataReader
-        Return CType(SqlHelper.ExecuteReader(ConnectionString, DatabaseOwner & ObjectQualifier & "GetCLink", ItemID, ModuleId), IDataReader)
+        Return SqlHelper.ExecuteReader(ConnectionString, DatabaseOwner & ObjectQualifier & "GetCLink", ItemID, ModuleId)
     End Function
 
     Public Overrides Sub UpdateCLink(ByVal ItemID As Integer, ByVal CategoryId As Integer, ByVal CreatedByUser As String, ByVal Title As String, ByVal Url As String, ByVal ImageUrl As String, ByVal ViewOrder As Integer, ByVal Description As String)
