@@ -254,11 +254,12 @@ Public MustInherit Class CLinks
                 ' Set before any binding, because lstCDLinkCategory_ItemDataBound shows this
                 ' text for links with an empty category.
                 NoCategory = Localization.GetString("NoCategory", LocalResourceFile)
-                ' An "H" setting gives LinkView 0. Any other value, including none, gives 1.
+                ' An "H" setting lays the links out horizontally. Any other value, including none,
+                ' lays them out vertically.
                 If Settings("linkview") = "H" Then
-                    LinkView = 0
+                    LinkView = RepeatDirection.Horizontal
                 Else
-                    LinkView = 1
+                    LinkView = RepeatDirection.Vertical
                 End If
                 Try
                     ' A missing setting converts to 0. A value that is not a number throws and
